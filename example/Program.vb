@@ -4,6 +4,11 @@ Imports Book_Provider
 
 Module Program
     Sub Main(args As String())
+        If args.Length = 0 Then
+            Console.Error.WriteLine("Usage: Example.exe <file.xml>")
+            Environment.ExitCode = 1
+            Return
+        End If
         Dim ds As New DataSet26()
         Dim ana = ds.T_Alumnos.AddT_AlumnosRow("2026", "Ana Gomez", "RNE-1001", "Tecnica", "3", "A", "Luis Vera", "01/03/2026")
         ds.T_Alumnos.AddT_AlumnosRow("2026", "Pedro Ruiz", "RNE-1002", "General", "2", "B", "Luis Vera", "01/03/2026")
